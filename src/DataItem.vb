@@ -221,9 +221,10 @@ Public Class DataItem
     End Sub
 
     ''' <summary>
-    ''' Appends to the current Children without clearing it.
+    ''' Appends to the current Children without clearing it; Nothing, from a removed item, appends none.
     ''' </summary>
     Friend Sub SetChildren(ByVal collection As ObservableCollection(Of DataItem))
+        If collection Is Nothing Then Exit Sub
         For Each item As DataItem In collection
             Children.Add(item)
         Next
