@@ -1,5 +1,5 @@
 ' Stand-in for the Silverlight runtime: the elements, templates and bindings that MainPage.xaml uses. Nothing
-' is rendered; layout values are kept as given.
+' is drawn.
 Imports System.ComponentModel
 Imports System.Globalization
 Imports System.Reflection
@@ -36,7 +36,7 @@ Public Class FrameworkElement
     End Function
 
     Public Sub SetBinding(ByVal propertyName As String, ByVal binding As Binding)
-        Dim expression As New BindingExpression(Me, [GetType]().GetProperty(propertyName), binding)
+        Dim expression As New BindingExpression With {.Target = Me, .TargetProperty = [GetType]().GetProperty(propertyName), .Binding = binding}
         bindings.Add(expression)
         expression.Attach(DataContext)
     End Sub
@@ -60,9 +60,6 @@ End Class
 Public Class DataTemplate
     Friend Factory As Func(Of Object)
 
-    ''' <summary>
-    ''' Creates the template's content anew from its XAML.
-    ''' </summary>
     Public Function LoadContent() As FrameworkElement
         Return DirectCast(Factory(), FrameworkElement)
     End Function
@@ -168,16 +165,10 @@ Namespace Data
     ''' when the source raises PropertyChanged for the binding's Path.
     ''' </summary>
     Friend Class BindingExpression
-        Private ReadOnly target As Object
-        Private ReadOnly targetProperty As PropertyInfo
-        Private ReadOnly binding As Binding
+        Friend Target As Object
+        Friend TargetProperty As PropertyInfo
+        Friend Binding As Binding
         Private source As Object
-
-        Public Sub New(ByVal target As Object, ByVal targetProperty As PropertyInfo, ByVal binding As Binding)
-            Me.target = target
-            Me.targetProperty = targetProperty
-            Me.binding = binding
-        End Sub
 
         Public Sub Attach(ByVal newSource As Object)
             If newSource Is source Then Return
@@ -190,16 +181,16 @@ Namespace Data
         End Sub
 
         Private Sub SourcePropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs)
-            If Not String.IsNullOrEmpty(binding.Path) AndAlso e.PropertyName = binding.Path Then Update()
+            If Not String.IsNullOrEmpty(Binding.Path) AndAlso e.PropertyName = Binding.Path Then Update()
         End Sub
 
         Private Sub Update()
             If source Is Nothing Then Return
-            Dim value = If(String.IsNullOrEmpty(binding.Path), source, CallByName(source, binding.Path, CallType.Get))
-            If binding.Converter IsNot Nothing Then
-                value = binding.Converter.Convert(value, targetProperty.PropertyType, Nothing, CultureInfo.CurrentCulture)
+            Dim value = If(String.IsNullOrEmpty(Binding.Path), source, CallByName(source, Binding.Path, CallType.Get))
+            If Binding.Converter IsNot Nothing Then
+                value = Binding.Converter.Convert(value, TargetProperty.PropertyType, Nothing, CultureInfo.CurrentCulture)
             End If
-            targetProperty.SetValue(target, XamlLoader.ConvertTo(value, targetProperty.PropertyType))
+            TargetProperty.SetValue(Target, XamlLoader.ConvertTo(value, TargetProperty.PropertyType))
         End Sub
     End Class
 

@@ -1,5 +1,4 @@
-' Stand-in for Telerik's controls for Silverlight: the tree view with its items, and the breadcrumb, with only
-' what MainPage and MainPage.xaml use.
+' Stand-in for Telerik's Silverlight tree view and breadcrumb, with only what MainPage and its XAML use.
 Imports System.Collections.Specialized
 Imports System.Windows
 Imports System.Windows.Data
@@ -27,9 +26,6 @@ End Class
 Public Class HierarchicalDataTemplate
     Inherits DataTemplate
 
-    ''' <summary>
-    ''' Evaluated on each item for the item's children.
-    ''' </summary>
     Public Property ItemsSource As Binding
 End Class
 
@@ -62,9 +58,6 @@ Public Class RadTreeView
         End Set
     End Property
 
-    ''' <summary>
-    ''' Setting another item raises SelectionChanged; setting the selected one raises nothing.
-    ''' </summary>
     Public Property SelectedItem As Object
         Get
             Return _selectedItem
@@ -83,16 +76,10 @@ Public Class RadTreeView
         Next
     End Sub
 
-    ''' <summary>
-    ''' The generated container that holds item, at any level; Nothing where none is generated.
-    ''' </summary>
     Public Function ContainerFromItemRecursive(ByVal item As Object) As RadTreeViewItem
         Return (From container In Generated(Containers) Where container.DataContext Is item).FirstOrDefault()
     End Function
 
-    ''' <summary>
-    ''' Follows the path level by level through the containers, expanding each one on the way.
-    ''' </summary>
     Public Sub BringPathIntoView(ByVal path As String)
         Dim level = Containers
         For Each segment As String In path.Split({PathSeparator}, StringSplitOptions.None)
@@ -173,9 +160,6 @@ Public Class RadTreeViewItem
         End Get
     End Property
 
-    ''' <summary>
-    ''' The item's value of the property that the tree's TextSearch.TextPath names.
-    ''' </summary>
     Friend ReadOnly Property Text As String
         Get
             Return CStr(CallByName(DataContext, ParentTreeView.TextPath, CallType.Get))
@@ -193,10 +177,6 @@ Public Class RadTreeViewItem
     End Function
 End Class
 
-''' <summary>
-''' ItemsSource is the top level, HierarchicalMemberPath names the children's property and TextModePath
-''' the text's.
-''' </summary>
 Public Class RadBreadcrumb
     Inherits FrameworkElement
 
@@ -217,8 +197,8 @@ Public Class RadBreadcrumb
     End Property
 
     ''' <summary>
-    ''' Resolved from the top level down; a path that resolves becomes Path, its item CurrentItem, and
-    ''' CurrentItemChanged is raised when that item changed. One that does not resolve changes nothing.
+    ''' Resolved from ItemsSource down through HierarchicalMemberPath by TextModePath; one that does not
+    ''' resolve changes nothing.
     ''' </summary>
     Public Property Path As String
         Get
