@@ -221,9 +221,10 @@ Public Class DataItem
     End Sub
 
     ''' <summary>
-    ''' Appends to the current Children without clearing it; Nothing, from a removed item, appends none.
+    ''' Replaces the items of Children with those of collection; Nothing, from a removed item, leaves it empty.
     ''' </summary>
     Friend Sub SetChildren(ByVal collection As ObservableCollection(Of DataItem))
+        Children.Clear()
         If collection Is Nothing Then Exit Sub
         For Each item As DataItem In collection
             Children.Add(item)

@@ -46,6 +46,10 @@ Public Class AppTests
         Assert.Same(Item("Station"), station.DataContext)
         Assert.True(station.ParentItem.IsExpanded AndAlso station.ParentItem.ParentItem.IsExpanded)
         Assert.Equal(allOk, Shown("Group", "SubGroup", "Station"))
+        ' A regenerated container converts its item again.
+        Dim converter As HierarchyConverter = page.Resources("HierarchyConverter")
+        converter.Convert(Item("Group"), Nothing, Nothing, Nothing)
+        Assert.Equal({Item("SubGroup")}, Item("Group").Children)
     End Sub
 
     <Fact>
