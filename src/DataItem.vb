@@ -131,8 +131,8 @@ Public Class DataItem
                     Img = okImage
                     ' An item with Id 0 does not pass Ok to a parent.
                     If Id > 0 Then
-                        Dim appointed = (From f In Owner Where f.Id = ParentId).ToList
-                        For Each item As DataItem In appointed
+                        Dim parents = (From f In Owner Where f.Id = ParentId).ToList
+                        For Each item As DataItem In parents
                             item.state = stateEnum.Ok
                             item.NotifyPropertyChanged("state")
                         Next
@@ -144,8 +144,8 @@ Public Class DataItem
                     NotifyPropertyChanged("state")
                     Img = okImage
                     If Id > 0 Then
-                        Dim appointed = (From f In Owner Where f.Id = ParentId).ToList
-                        For Each item As DataItem In appointed
+                        Dim parents = (From f In Owner Where f.Id = ParentId).ToList
+                        For Each item As DataItem In parents
                             item.state = stateEnum.Ok
                             item.NotifyPropertyChanged("state")
                         Next
