@@ -31,7 +31,7 @@ Public Partial Class App
             Dim errorMsg As String = e.ExceptionObject.Message + e.ExceptionObject.StackTrace
             ' Double quotes become single quotes and CRLF becomes a literal \n so the text fits
             ' inside the JavaScript string literal below.
-            errorMsg = errorMsg.Replace(""""c, "'"c).Replace(Convert.ToChar(13) & Convert.ToChar(10), "\n")
+            errorMsg = errorMsg.Replace(""""c, "'"c).Replace(vbCrLf, "\n")
             System.Windows.Browser.HtmlPage.Window.Eval("throw new Error(""Unhandled Error in Silverlight Application " + errorMsg + """);")
         Catch
         End Try
