@@ -33,20 +33,19 @@ Public Class HierarchyConverter
         End If
         Dim itemCollection = TryCast(value, DataItemCollection)
         If Not itemCollection Is Nothing Then
-            Dim oc = itemCollection
             ' The top level is the entries with ParentId 0; with the sample data that is Group (Id
             ' 10), not RootItem, whose ParentId is -1.
             Dim newItems = New ObservableCollection(Of DataItem)((From i In itemCollection Where i.ParentId = 0))
-            If oc IsNot Nothing Then
+            If itemCollection IsNot Nothing Then
                 ' The handler is attached only on the first conversion of a collection; later
                 ' conversions just register another view.
-                If Not collectionToNewItemsMap.ContainsKey(oc) Then
-                    AddHandler oc.CollectionChanged, AddressOf observableItems_CollectionChanged
+                If Not collectionToNewItemsMap.ContainsKey(itemCollection) Then
+                    AddHandler itemCollection.CollectionChanged, AddressOf observableItems_CollectionChanged
                 End If
-                If Not collectionToNewItemsMap.ContainsKey(oc) Then
-                    collectionToNewItemsMap(oc) = New List(Of ObservableCollection(Of DataItem))()
+                If Not collectionToNewItemsMap.ContainsKey(itemCollection) Then
+                    collectionToNewItemsMap(itemCollection) = New List(Of ObservableCollection(Of DataItem))()
                 End If
-                collectionToNewItemsMap(oc).Add(newItems)
+                collectionToNewItemsMap(itemCollection).Add(newItems)
             End If
             Return newItems
         End If
